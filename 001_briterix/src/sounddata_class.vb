@@ -112,7 +112,7 @@ Public Class sounddata_class
             ' StreamSize is updated as a side effect, even if no type is recognised.
             w_fsize = fs.Length                         ' get file stream size
 
-            ' Files of 4 bytes or fewer are not read and return FT_NOP.
+            ' Files of 3 bytes or fewer are not read and return FT_NOP.
             If w_fsize > 3 Then
 
                 buf = br.ReadBytes(4)                   ' get first 4 bytes
