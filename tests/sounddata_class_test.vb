@@ -29,7 +29,8 @@ Public Class sounddata_class_test
 
     <TestCase(New Byte() {&H52, &H49, &H46, &H46}, 1)>
     <TestCase(New Byte() {&HFF, &HFB, &H90, &H0}, 2)>
-    <TestCase(New Byte() {&H49, &H44, &H33, &H3}, 0)>
+    <TestCase(New Byte() {&HFF, &HF3, &H90, &H0}, 2)>
+    <TestCase(New Byte() {&H49, &H44, &H33, &H3}, 2)>
     <TestCase(New Byte() {&HFF, &HFB, &H90}, 0)>
     Public Sub chkFileType_tells_type_from_first_bytes(ByVal head() As Byte, ByVal expected As Integer)
         Dim fpath As String = Path.Combine(test_files.dir, BitConverter.ToString(head) & ".bin")
@@ -37,6 +38,27 @@ Public Class sounddata_class_test
         Dim cls_sound As New sounddata_class
         Assert.That(cls_sound.chkFileType(fpath), [Is].EqualTo(expected))
         Assert.That(cls_sound.StreamSize, [Is].EqualTo(head.Length))
+    End Sub
+
+    ''' <summary>
+    ''' A file that another program holds open for reading, as a player does, can be read but not
+    ''' written.
+    ''' </summary>
+    <Test>
+    Public Sub reads_type_and_tag_of_file_held_open_for_reading()
+        Dim fpath As String = Path.Combine(test_files.dir, "held.mp3")
+        Dim song(299) As Byte
+        song(0) = &HFF
+        song(1) = &HFB
+        Encoding.ASCII.GetBytes("TAGHeld").CopyTo(song, 300 - 128)
+        File.WriteAllBytes(fpath, song)
+        Dim cls_sound As New sounddata_class
+        Using New FileStream(fpath, FileMode.Open, FileAccess.Read)
+            Assert.That(cls_sound.chkFileType(fpath), [Is].EqualTo(2))
+            Assert.That(cls_sound.ChkID3Tag(fpath), [Is].True)
+            Assert.That(cls_sound.GetID3Tag(fpath), [Is].EqualTo(0))
+        End Using
+        Assert.That(cls_sound.SongName, [Is].EqualTo("Held"))
     End Sub
 
     <Test>

@@ -68,7 +68,10 @@ Public Class wave_class_test
     <Test>
     Public Sub makeSplitMusicData2_writes_inclusive_range_after_46_byte_header()
         Dim src As String = test_files.wavfile("split.wav")
-        Assert.That(checkedwave(src).makeSplitMusicData2(54, 153, "split_000.wav", New System.Windows.Forms.ProgressBar()), [Is].EqualTo(0))
+        ' Another reader holding the source open, as a player does, leaves it readable.
+        Using New FileStream(src, FileMode.Open, FileAccess.Read)
+            Assert.That(checkedwave(src).makeSplitMusicData2(54, 153, "split_000.wav", New System.Windows.Forms.ProgressBar()), [Is].EqualTo(0))
+        End Using
         Dim partpath As String = Path.Combine(test_files.dir, "split_000.wav")
         Dim part() As Byte = File.ReadAllBytes(partpath)
         Assert.That(part.Length, [Is].EqualTo(146))
@@ -113,7 +116,9 @@ Public Class wave_class_test
     <TestCase(50000, 50100, 50000 - 44100, 44100 + 100 + 3 * 44100)>
     Public Sub makeMusicData_writes_lead_in_and_range(ByVal stpos As Integer, ByVal edpos As Integer, ByVal readfrom As Integer, ByVal datalen As Integer)
         Dim src As String = test_files.wavfile("music" & stpos & ".wav", datalen:=300000)
-        Assert.That(checkedwave(src).makeMusicData(stpos, edpos, "music" & stpos & "_cut.wav"), [Is].EqualTo(0))
+        Using New FileStream(src, FileMode.Open, FileAccess.Read)
+            Assert.That(checkedwave(src).makeMusicData(stpos, edpos, "music" & stpos & "_cut.wav"), [Is].EqualTo(0))
+        End Using
         Dim part() As Byte = File.ReadAllBytes(Path.Combine(test_files.dir, "music" & stpos & "_cut.wav"))
         Assert.That(part.Length, [Is].EqualTo(46 + datalen))
         Assert.That(BitConverter.ToInt32(part, 4), [Is].EqualTo(datalen + 38))
@@ -123,8 +128,11 @@ Public Class wave_class_test
 
     <Test>
     Public Sub ReadSilentData_and_ReadWaveData_read_known_bytes()
-        Dim cls_wave As wave_class = checkedwave(test_files.wavfile("read.wav"))
-        Assert.That(cls_wave.openbin(), [Is].EqualTo(0))
+        Dim src As String = test_files.wavfile("read.wav")
+        Dim cls_wave As wave_class = checkedwave(src)
+        Using New FileStream(src, FileMode.Open, FileAccess.Read)
+            Assert.That(cls_wave.openbin(), [Is].EqualTo(0))
+        End Using
         Assert.That(cls_wave.ReadSilentData(54), [Is].EqualTo(&HB0AS))
         cls_wave.ReadWaveData(44, 7)
         Assert.That(cls_wave.ReadBuf, [Is].EqualTo(New Byte() {0, 1, 2, 3, 4, 5, 6, 7}))

@@ -190,9 +190,6 @@ Public Class fileString_class
                 wRet += DS
             End If
         Next
-        ' Because of this line, one more DS follows the separator already added after the last
-        ' kept part.
-        wRet += DS
         ret = tmp(tmp.GetUpperBound(0))
 
         getPathFromFullpath = wRet

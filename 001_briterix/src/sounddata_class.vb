@@ -106,7 +106,7 @@ Public Class sounddata_class
 
         Try
 
-            fs = New System.IO.FileStream(path, IO.FileMode.Open)
+            fs = New System.IO.FileStream(path, IO.FileMode.Open, IO.FileAccess.Read)
             br = New IO.BinaryReader(fs)
 
             ' StreamSize is updated as a side effect, even if no type is recognised.
@@ -118,8 +118,9 @@ Public Class sounddata_class
                 buf = br.ReadBytes(4)                   ' get first 4 bytes
 
                 ' An MP3 frame header starts with &HFF and a high nibble of &HF0 in the second
-                ' byte; v2 is bit 3 and v3 is bits 2-1 of that byte. For example, a second byte of
-                ' &HFB gives v1 = &HF0, v2 = 1, v3 = 1, which is accepted.
+                ' byte; v2 is bit 3 (1 for MPEG-1, 0 for MPEG-2) and v3 is bits 2-1 of that byte,
+                ' 1 for Layer III. For example, &HFB and &HF3 both give v3 = 1 and are accepted. A
+                ' file that starts with an ID3v2 tag ("ID3") is an MP3 too.
                 v1 = buf(1) And &HF0                    ' check wav and mp3 id
                 v2 = (buf(1) And &H8) >> 3
                 v3 = (buf(1) And &H6) >> 1
@@ -127,7 +128,9 @@ Public Class sounddata_class
                 ' All four leading bytes must match exactly for a WAV file.
                 If (buf(0) = &H52) And (buf(1) = &H49) And (buf(2) = &H46) And (buf(3) = &H46) Then
                     wRet = FT_WAV
-                ElseIf (buf(0) = &HFF) And (v1 = &HF0) And (v2 = &H1) And (v3 = &H1) Then
+                ElseIf (buf(0) = &HFF) And (v1 = &HF0) And (v3 = &H1) Then
+                    wRet = FT_MP3
+                ElseIf (buf(0) = &H49) And (buf(1) = &H44) And (buf(2) = &H33) Then
                     wRet = FT_MP3
                 End If
             End If
@@ -339,8 +342,9 @@ Public Class sounddata_class
             wsize = i
             fr_byte(wsize) = wtagtype(0)                        'write tagtype
 
-            ' FileMode.Create truncates the file, so its whole content is rewritten from fr_byte.
-            fw = New IO.FileStream(path, IO.FileMode.Create)    ' write
+            ' FileMode.Open writes fr_byte over the file without truncating it first, so a failed
+            ' write leaves the audio data as it was.
+            fw = New IO.FileStream(path, IO.FileMode.Open)      ' write
             bw = New IO.BinaryWriter(fw)
            
             ' The byte count written is fi_size when a tag is replaced, or fi_size + 128 when one
@@ -371,7 +375,12 @@ Public Class sounddata_class
             End If
 
             If bw IsNot Nothing Then
-                bw.Close()
+                ' Closing flushes what a failed write left behind, which fails again and would
+                ' throw from here; the first error is the one kept.
+                Try
+                    bw.Close()
+                Catch
+                End Try
                 bw = Nothing
             End If
 
@@ -422,7 +431,7 @@ Public Class sounddata_class
         ReDim wreserved(2)
 
         Try
-            fr = New IO.FileStream(path, IO.FileMode.Open)
+            fr = New IO.FileStream(path, IO.FileMode.Open, IO.FileAccess.Read)
             br = New IO.BinaryReader(fr)
             fi_size = fr.Length
 
@@ -526,7 +535,7 @@ Public Class sounddata_class
         ReDim wreserved(2)
 
         Try
-            fr = New IO.FileStream(path, IO.FileMode.Open)
+            fr = New IO.FileStream(path, IO.FileMode.Open, IO.FileAccess.Read)
             br = New IO.BinaryReader(fr)
 
             cnt = fr.Length

@@ -332,7 +332,6 @@ Public Class wave_class
                 ifdata.Path &= DS
             End If
         Next
-        ifdata.Path &= DS
         ifdata.FileName = ary(ary.GetUpperBound(0))
         ' Code page 932 maps these ASCII tags byte for byte.
         w_RIFF = Encoding.GetEncoding(932).GetString(ifdata.ReadBinDataAs32tring(0)).Trim
@@ -520,9 +519,11 @@ Public Class wave_class
         ' ReDim gives bardatasize + 1 bytes. The final Write leaves out the last one, so exactly
         ' bardatasize bytes are written.
         ReDim temp_byte(bardatasize)
+        Dim s_stream As FileStream = Nothing
+        Dim d_stream As FileStream = Nothing
         Try
-            Dim s_stream As New FileStream(w_path & w_filename, FileMode.Open)
-            Dim d_stream As New FileStream(w_path & fname, FileMode.Create)
+            s_stream = New FileStream(w_path & w_filename, FileMode.Open, FileAccess.Read)
+            d_stream = New FileStream(w_path & fname, FileMode.Create)
             s_stream.Seek(CLng(stpos - samples * dnumber), SeekOrigin.Begin)
             ' If the source ends early, Read returns fewer bytes and the rest of temp_byte stays
             ' zero, so the output is padded with silence.
@@ -560,6 +561,8 @@ Public Class wave_class
             d_stream.Close()
             makeMusicData = 0
         Catch ex As Exception
+            If s_stream IsNot Nothing Then s_stream.Close()
+            If d_stream IsNot Nothing Then d_stream.Close()
             err_str = ex.Message
             makeMusicData = -1
         End Try
@@ -570,7 +573,7 @@ Public Class wave_class
     ''' </summary>
     Public Function openbin() As Long
         Try
-            m_stream = New FileStream(w_path & w_filename, FileMode.Open)
+            m_stream = New FileStream(w_path & w_filename, FileMode.Open, FileAccess.Read)
             m_binreader = New BinaryReader(m_stream)
             openbin = 0
         Catch ex As Exception
@@ -706,10 +709,12 @@ Public Class wave_class
         fmtchunklength = CInt(readdata + 38)
         m_wavehead.chunklength = BitConverter.GetBytes(fmtchunklength)
 
+        Dim s_stream As FileStream = Nothing
+        Dim d_stream As FileStream = Nothing
         Try
 
-            Dim s_stream As New FileStream(w_path & w_filename, FileMode.Open)
-            Dim d_stream As New FileStream(w_path & fname, FileMode.Create)
+            s_stream = New FileStream(w_path & w_filename, FileMode.Open, FileAccess.Read)
+            d_stream = New FileStream(w_path & fname, FileMode.Create)
             d_stream.Seek(0, SeekOrigin.Begin)
             d_stream.Write(m_wavehead.tag, 0, m_wavehead.tag.Length)
             d_stream.Seek(4, SeekOrigin.Begin)
@@ -790,6 +795,8 @@ Public Class wave_class
             d_stream.Close()
             makeSplitMusicData2 = 0
         Catch ex As Exception
+            If s_stream IsNot Nothing Then s_stream.Close()
+            If d_stream IsNot Nothing Then d_stream.Close()
             err_str = ex.Message
             makeSplitMusicData2 = -1
         End Try

@@ -337,7 +337,7 @@ Public Class wavecutter
                 Label2.Text = EM
                 Label2.Refresh()
                 initpb()
-                cutLimit()
+                cutAntiLimit()
                 Exit Sub
             Else
 
@@ -353,12 +353,16 @@ Public Class wavecutter
 
         Next
 
+        'メッセージ表示
+        ' After a cancel the loop is left with Exit For, and the user is told the split stopped.
+        If cls_wave.setstop = True Then
+            MsgBox("分割を中断しました．", MsgBoxStyle.Exclamation, "中断")
+        Else
+            MsgBox("分割完了しました．", MsgBoxStyle.Information, "完了")
+        End If
+
         '処理中断解除
         cls_wave.setstop = False
-
-        'メッセージ表示
-        MsgBox("分割完了しました．", MsgBoxStyle.Information, "完了")
-        ' This message and reset also run after a cancel, since the loop is left with Exit For.
         Label2.Text = EM
         Label2.Refresh()
         initpb()
