@@ -169,7 +169,7 @@ Public Class wave_class
             ' One second of 16-bit stereo is rate × 4 bytes, e.g. 44100 → 176400. ReDim takes the
             ' upper bound, so mbuf gets ONESEC × BUFUNIT + 1 bytes (1,764,001 at 44.1 kHz).
             ONESECSAMPLES = w_samplingrate
-            ONESEC = CInt(ONESECSAMPLES * 4)
+            ONESEC = ONESECSAMPLES * 4
             ReDim mbuf(ONESEC * BUFUNIT)
         End Set
     End Property
@@ -232,8 +232,8 @@ Public Class wave_class
         Get
             Return w_stopflg
         End Get
-        Set(ByVal aryno As Boolean)
-            w_stopflg = aryno
+        Set(ByVal value As Boolean)
+            w_stopflg = value
         End Set
     End Property
 
@@ -326,7 +326,7 @@ Public Class wave_class
         ' Empty path segments are skipped, and the last segment is taken as the file name.
         ary = Split(path, DS)
         ifdata.Path = EM
-        For i = 0 To CInt(UBound(ary) - 1)
+        For i = 0 To UBound(ary) - 1
             If Not ary(i) = EM Then
                 ifdata.Path += ary(i)
                 ifdata.Path &= DS
@@ -381,7 +381,7 @@ Public Class wave_class
         ' Same sizing as the samplingrate setter. It runs before the bit-depth test, so mbuf is
         ' resized even when the file then fails as non-16-bit.
         ONESECSAMPLES = w_samplingrate
-        ONESEC = CInt(ONESECSAMPLES * 4)
+        ONESEC = ONESECSAMPLES * 4
         ReDim mbuf(ONESEC * BUFUNIT)
 
         w_speed = ifdata.ReadBinDataAs32(s_pos + 16)
@@ -436,34 +436,24 @@ Public Class wave_class
     '試験コード
     Public Function makeMusicData(ByVal stpos As Integer, ByVal edpos As Integer, ByVal fname As String) As Long
         Dim bytexch As Integer
-        Dim bytesmpl As Integer
-        Dim avbytes As Integer
         Dim bit_samples As Integer
         Dim blockalign As Short
         Dim ch As Short
-        Dim stmp As Short
-        Dim fmtchunklength As Integer
+        Dim riffchunklength As Integer
         Dim hchunklength As Integer
         Dim dchunklength As Integer
         Dim formattag As Short
-        Dim whead(46) As Byte
         Dim samples As Integer, bardatasize As Integer
         Dim dnumber As Integer
         Dim readdata As Integer
-        Dim i As Integer
-        Dim waitdata(4) As Byte
 
         ' ONESECSAMPLES is added to byte offsets here, so each unit is rate bytes: 44100 bytes, a
         ' quarter second of stereo 16-bit audio at 44.1 kHz.
         samples = ONESECSAMPLES
-        bardatasize = ONESECSAMPLES
         dnumber = 1
         readdata = 3
 
         bardatasize = edpos - stpos
-        For i = 0 To 3
-            waitdata(i) = 0
-        Next
         ' One unit of lead-in is taken only when it would not reach back into the first 46 bytes.
         If stpos - samples * dnumber < DATA_START_POS Then dnumber = 0
         ' Example at 44100 with stpos 100000 and edpos 200000: 44100 + 100000 + 3 × 44100 = 276400
@@ -477,7 +467,7 @@ Public Class wave_class
         '"fmt "
         m_wavehead.tag2 = Encoding.GetEncoding(932).GetBytes(WAV_FMT)
         'fmtチャンクのバイト数
-        hchunklength = 18
+        hchunklength = CHUNK_FMT_BYTE_18
         m_wavehead.chunklength2 = BitConverter.GetBytes(hchunklength)
 
         'フォーマットID リニアPCMならば1
@@ -485,7 +475,7 @@ Public Class wave_class
         m_wavehead.formattag = BitConverter.GetBytes(formattag)
 
         'チャンネル数 ステレオなら2
-        ch = 2
+        ch = PCM_CH_STEREO
         m_wavehead.channels = BitConverter.GetBytes(ch)
 
         'サンプリング周期
@@ -495,7 +485,7 @@ Public Class wave_class
         bytexch = ONESECSAMPLES * 4 '1秒間の平均バイト数
         m_wavehead.avgbytes = BitConverter.GetBytes(bytexch)
 
-        bit_samples = 16
+        bit_samples = PCM_BIT_16
         blockalign = CType(ch * bit_samples / 8, Short) 'ブロックアライメント
         m_wavehead.blockalign = BitConverter.GetBytes(blockalign)
 
@@ -510,9 +500,9 @@ Public Class wave_class
         m_wavehead.chunklength3 = BitConverter.GetBytes(dchunklength)
 
         'ファイル全体のバイト数
-        fmtchunklength = dchunklength + 38
+        riffchunklength = dchunklength + 38
         ' The RIFF size is the file length minus 8, so data length + 46 − 8 = data length + 38.
-        m_wavehead.chunklength = BitConverter.GetBytes(fmtchunklength)
+        m_wavehead.chunklength = BitConverter.GetBytes(riffchunklength)
 
         'Write Wavehead
         Dim temp_byte() As Byte
@@ -555,7 +545,7 @@ Public Class wave_class
             d_stream.Write(m_wavehead.tag3, 0, m_wavehead.tag3.Length)
             d_stream.Seek(42, SeekOrigin.Begin)
             d_stream.Write(m_wavehead.chunklength3, 0, m_wavehead.chunklength3.Length)
-            d_stream.Seek(46, SeekOrigin.Begin)
+            d_stream.Seek(DATA_START_POS, SeekOrigin.Begin)
             d_stream.Write(temp_byte, 0, temp_byte.Length - 1)
             s_stream.Close()
             d_stream.Close()
@@ -639,34 +629,19 @@ Public Class wave_class
     ''' </summary>
     Public Function makeSplitMusicData2(ByVal stpos As Double, ByVal edpos As Double, ByVal fname As String, ByVal pb As System.Windows.Forms.ProgressBar) As Long
         Dim bytexch As Integer
-        Dim bytesmpl As Integer
-        Dim avbytes As Integer
         Dim bit_samples As Integer
         Dim blockalign As Short
         Dim ch As Short
-        Dim stmp As Short
-        Dim fmtchunklength As Integer
+        Dim riffchunklength As Integer
         Dim hchunklength As Integer
         Dim dchunklength As Integer
         Dim formattag As Short
-        Dim whead(46) As Byte
-        Dim samples As Integer, bardatasize As Integer, readdata As Double, leftsize As Double
-        Dim i As Integer
-        Dim waitdata(3) As Byte
+        Dim readdata As Double
         Dim loopmax As Integer
         Dim loopcnt As Long, lefts As Long, leftdata As Long, blockno As Long, srcpos As Double, dstpos As Double
 
-        samples = ONESECSAMPLES
-        bardatasize = ONESECSAMPLES
-
         ' Inclusive range: edpos − stpos + 1 bytes.
         readdata = edpos - stpos + 1
-
-        For i = 0 To 3
-            waitdata(i) = 0
-        Next
-
-        leftsize = CDbl(readdata)
 
         '【WAVEヘッダー】
         '"RIFF"
@@ -676,7 +651,7 @@ Public Class wave_class
         '"fmt "
         m_wavehead.tag2 = Encoding.GetEncoding(932).GetBytes(WAV_FMT)
         'fmtチャンクのバイト数
-        hchunklength = 18
+        hchunklength = CHUNK_FMT_BYTE_18
         m_wavehead.chunklength2 = BitConverter.GetBytes(hchunklength)
 
         'フォーマットID リニアPCMならば1
@@ -684,7 +659,7 @@ Public Class wave_class
         m_wavehead.formattag = BitConverter.GetBytes(formattag)
 
         'チャンネル数 ステレオなら2
-        ch = 2
+        ch = PCM_CH_STEREO
         m_wavehead.channels = BitConverter.GetBytes(ch)
 
         'サンプリング周期
@@ -693,7 +668,7 @@ Public Class wave_class
         bytexch = ONESECSAMPLES * 4 '1秒間の平均バイト数
         m_wavehead.avgbytes = BitConverter.GetBytes(bytexch)
 
-        bit_samples = 16
+        bit_samples = PCM_BIT_16
         blockalign = CType(ch * bit_samples / 8, Short) 'ブロックアライメント
         m_wavehead.blockalign = BitConverter.GetBytes(blockalign)
 
@@ -706,8 +681,8 @@ Public Class wave_class
         m_wavehead.chunklength3 = BitConverter.GetBytes(dchunklength)
 
         'ファイル全体のバイト数
-        fmtchunklength = CInt(readdata + 38)
-        m_wavehead.chunklength = BitConverter.GetBytes(fmtchunklength)
+        riffchunklength = CInt(readdata + 38)
+        m_wavehead.chunklength = BitConverter.GetBytes(riffchunklength)
 
         Dim s_stream As FileStream = Nothing
         Dim d_stream As FileStream = Nothing
@@ -741,7 +716,7 @@ Public Class wave_class
             d_stream.Write(m_wavehead.tag3, 0, m_wavehead.tag3.Length)
             d_stream.Seek(42, SeekOrigin.Begin)
             d_stream.Write(m_wavehead.chunklength3, 0, m_wavehead.chunklength3.Length)
-            d_stream.Seek(46, SeekOrigin.Begin)
+            d_stream.Seek(DATA_START_POS, SeekOrigin.Begin)
 
             loopcnt = CLng(edpos - stpos + 1)
             ' 16777216 = 2^24 bytes per block. writedate has one spare element, because Dim takes
@@ -766,7 +741,7 @@ Public Class wave_class
                 srcpos = lefts * blockno + stpos
                 s_stream.Seek(CLng(srcpos), SeekOrigin.Begin)
                 s_stream.Read(writedate, 0, CInt(lefts))
-                dstpos = lefts * blockno + 46
+                dstpos = lefts * blockno + DATA_START_POS
                 d_stream.Seek(CLng(dstpos), SeekOrigin.Begin)
                 d_stream.Write(writedate, 0, CInt(lefts))
                 ' Lets the form process events between blocks, including a stop request. Other UI
@@ -783,7 +758,7 @@ Public Class wave_class
                 srcpos = lefts * loopmax + stpos
                 s_stream.Seek(CLng(srcpos), SeekOrigin.Begin)
                 s_stream.Read(writedate, 0, CInt(leftdata))
-                dstpos = lefts * loopmax + 46
+                dstpos = lefts * loopmax + DATA_START_POS
                 d_stream.Seek(CLng(dstpos), SeekOrigin.Begin)
                 d_stream.Write(writedate, 0, CInt(leftdata))
                 Application.DoEvents()
