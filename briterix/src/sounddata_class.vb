@@ -92,16 +92,14 @@ Public Class sounddata_class
     ''' </summary>
     Public Function chkFileType(ByVal path As String) As Integer
 
-        Dim v1, v2, v3 As Byte
+        Dim v1, v3 As Byte
         Dim wRet As Integer = 0
         Dim br As System.IO.BinaryReader
         Dim fs As System.IO.FileStream
-        Dim bufenc As System.Text.Encoding
 
         Dim buf() As Byte
 
         fs = Nothing
-        bufenc = System.Text.Encoding.Default
         ReDim buf(3)
 
         Try
@@ -118,11 +116,10 @@ Public Class sounddata_class
                 buf = br.ReadBytes(4)                   ' get first 4 bytes
 
                 ' An MP3 frame header starts with &HFF and a high nibble of &HF0 in the second
-                ' byte; v2 is bit 3 (1 for MPEG-1, 0 for MPEG-2) and v3 is bits 2-1 of that byte,
-                ' 1 for Layer III. For example, &HFB and &HF3 both give v3 = 1 and are accepted. A
-                ' file that starts with an ID3v2 tag ("ID3") is an MP3 too.
+                ' byte; v3 is bits 2-1 of that byte, 1 for Layer III. For example, &HFB and &HF3
+                ' both give v3 = 1 and are accepted. A file that starts with an ID3v2 tag ("ID3")
+                ' is an MP3 too.
                 v1 = buf(1) And &HF0                    ' check wav and mp3 id
-                v2 = (buf(1) And &H8) >> 3
                 v3 = (buf(1) And &H6) >> 1
     
                 ' All four leading bytes must match exactly for a WAV file.
@@ -167,7 +164,6 @@ Public Class sounddata_class
         Dim wsize As Integer
         Dim j As Integer
 
-        Dim bufenc As System.Text.Encoding
         Dim tagbuf() As Byte
         Dim wsongname() As Byte
         Dim wartist() As Byte
@@ -187,8 +183,6 @@ Public Class sounddata_class
         Dim fw As System.IO.FileStream = Nothing
         Dim bw As System.IO.BinaryWriter = Nothing
         Dim br As System.IO.BinaryReader = Nothing
-
-        bufenc = System.Text.Encoding.Default
 
         ReDim tagbuf(TAG_SIZE - 1)
         ReDim wsongname(29)
@@ -411,7 +405,6 @@ Public Class sounddata_class
         Dim i As Double
         Dim fi As Byte
         Dim fi_size As Double
-        Dim bufenc As System.Text.Encoding
         Dim tagbuf() As Byte
         Dim wsongname() As Byte
         Dim wartist() As Byte
@@ -422,7 +415,6 @@ Public Class sounddata_class
         Dim fr As System.IO.FileStream = Nothing
         Dim br As System.IO.BinaryReader = Nothing
 
-        bufenc = System.Text.Encoding.Default
         ReDim tagbuf(TAG_SIZE - 1)
         ReDim wsongname(29)
         ReDim wartist(29)
@@ -522,7 +514,6 @@ Public Class sounddata_class
         Dim cnt As Double
         Dim i As Double
         Dim fi As Byte
-        Dim bufenc As System.Text.Encoding
 
         Dim tagbuf() As Byte
         Dim wreserved() As Byte
@@ -530,7 +521,6 @@ Public Class sounddata_class
         Dim fr As System.IO.FileStream = Nothing
         Dim br As System.IO.BinaryReader = Nothing
 
-        bufenc = System.Text.Encoding.Default
         ReDim tagbuf(TAG_SIZE - 1)
         ReDim wreserved(2)
 
@@ -540,7 +530,7 @@ Public Class sounddata_class
 
             cnt = fr.Length
             ' Files shorter than 256 bytes are always treated as untagged.
-            If (cnt - 128) < 128 Then
+            If (cnt - TAG_SIZE) < TAG_SIZE Then
                 ChkID3Tag = False
                 br.Close()
                 br = Nothing
