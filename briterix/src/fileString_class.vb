@@ -21,13 +21,8 @@ Public Class fileString_class
         Dim mline As Array
         Dim i As Integer
         Dim cl1 As String = EM
-        Dim wRet As String = EM
-        Dim wSub As String = EM
-        cl1 = EM
 
         mline = fname.Split(".")            ' 分解
-        cl1 = EM
-        wSub = EM
 
         ' The last part is excluded as the suffix. Parts equal to EM are skipped, so that many
         ' dots do not appear.
@@ -41,9 +36,7 @@ Public Class fileString_class
             cl1 = cl1.Substring(0, cl1.Length - 1)
         End If
 
-        wSub = mline(mline.GetUpperBound(0))    ' サフィックス
-        wRet = cl1                              ' file名分離
-        Return wRet
+        Return cl1                              ' file名分離
 
     End Function
 
@@ -53,30 +46,10 @@ Public Class fileString_class
     ''' </summary>
     Public Function getFilenameSub(ByVal fname As String) As String
         Dim mline As Array
-        Dim i As Integer
-        Dim cl1 As String = EM
-        Dim wRet As String = EM
-        Dim wSub As String = EM
-        cl1 = EM
 
         mline = fname.Split(".")            ' 分解
-        cl1 = EM
-        wSub = EM
 
-        For i = 0 To mline.GetUpperBound(0) - 1
-            If mline(i).ToString <> EM Then
-                cl1 += mline(i) + "."
-            End If
-        Next
-
-        If cl1.EndsWith(".") Then
-            cl1 = cl1.Substring(0, cl1.Length - 1)
-        End If
-
-        wSub = mline(mline.GetUpperBound(0))    ' サフィックス
-        wRet = wSub                             ' file名分離
-
-        Return wRet
+        Return mline(mline.GetUpperBound(0))    ' サフィックス
 
     End Function
 
@@ -90,7 +63,6 @@ Public Class fileString_class
         Dim wRetFilePath As String
         Dim efn As String
         Dim cnt As Integer
-        Dim wret As String
         wSub = getFilenameSub(fname)                     ' サフィックスを取得
         wCore = getFilenameCore(fname)                   ' ファイル名を取得
 
@@ -104,8 +76,7 @@ Public Class fileString_class
             efn = wCore + "_" + Format(cnt) + "." + wSub
             cnt += 1
         Loop
-        wret = efn
-        Return (wret)
+        Return (efn)
 
     End Function
 
@@ -116,18 +87,15 @@ Public Class fileString_class
         Dim wCore As String = EM
         Dim wSub As String = EM
         Dim wRetFilePath As String
-        Dim efn As String
         Dim cnt As Integer
 
         wSub = getFilenameSub(fname)                     ' サフィックスを取得
         wCore = getFilenameCore(fname)                   ' ファイル名を取得
 
         wRetFilePath = path + fname
-        efn = fname
         cnt = 0
         Do While IO.File.Exists(wRetFilePath)
             wRetFilePath = path + wCore + "_" + Format(cnt) + "." + wSub
-            efn = wCore + "_" + Format(cnt) + "." + wSub
             cnt += 1
         Loop
         Return (wRetFilePath)
@@ -141,26 +109,13 @@ Public Class fileString_class
     Public Function getFilenameFromFullpath(ByVal path As String) As String
         Dim tmp As Array
         Dim ret As String = EM
-        Dim wRet As String = EM
-        Dim i As Integer
 
         getFilenameFromFullpath = EM
-        ret = EM
-        wRet = EM
-        tmp = Nothing
 
         If path = EM Then Return path
 
         tmp = Strings.Split(path.Trim(), DS)
 
-        ' This loop only builds wRet, which this function never returns.
-        For i = 0 To UBound(tmp) - 1
-            If tmp(i) <> EM Then
-                wRet += tmp(i)
-                wRet += DS
-            End If
-        Next
-        wRet += DS
         ret = tmp(tmp.GetUpperBound(0))
         getFilenameFromFullpath = ret
 
@@ -171,14 +126,10 @@ Public Class fileString_class
     ''' </summary>
     Public Function getPathFromFullpath(ByVal path As String) As String
         Dim tmp As Array
-        Dim ret As String = EM
         Dim wRet As String = EM
         Dim i As Integer
 
         getPathFromFullpath = EM
-        ret = EM
-        wRet = EM
-        tmp = Nothing
 
         If path = EM Then Return path
 
@@ -190,7 +141,6 @@ Public Class fileString_class
                 wRet += DS
             End If
         Next
-        ret = tmp(tmp.GetUpperBound(0))
 
         getPathFromFullpath = wRet
 
