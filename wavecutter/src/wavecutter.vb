@@ -220,9 +220,6 @@ Public Class wavecutter
             Exit Sub
         End If
 
-        '開始ポジションセット
-        Dim readPosition As Double = DATA_START_POS
-
         Dim originalFilesize As Double
         Dim orgBaseName As String
         Dim orgSubName As String
@@ -251,8 +248,6 @@ Public Class wavecutter
         '-----------------------------------------------
         '実処理
         '-----------------------------------------------
-        Dim f As Boolean = False
-
         'その他各種設定
         cancel_button.Focus()
 
@@ -285,26 +280,26 @@ Public Class wavecutter
         End If
 
         '処理割当用各配列用意
-        Dim s_time(cnt) As Double
-        Dim e_time(cnt) As Double
+        Dim s_pos(cnt) As Double
+        Dim e_pos(cnt) As Double
         Dim b As Integer
         For b = 0 To cnt - 1
             If b = 0 Then
                 'サイズ0-->スタート時間を開始ポジションにする
-                s_time(b) = cls_wave.readStartPos
+                s_pos(b) = cls_wave.readStartPos
                 ' Ranges are inclusive byte offsets. A 2 GB part carries 2,147,483,648 - 46 =
                 ' 2,147,483,602 data bytes, so with its header it is exactly splitSize long.
-                e_time(b) = cls_wave.readStartPos + splitSize - DATA_START_POS - 1
+                e_pos(b) = cls_wave.readStartPos + splitSize - DATA_START_POS - 1
 
             Else
                 ' Each range starts on the byte after the previous one ends, so no byte is skipped
                 ' or written twice.
-                s_time(b) = e_time(b - 1) + 1
+                s_pos(b) = e_pos(b - 1) + 1
                 If b = cnt - 1 Then
                     ' The last part runs to the final byte of the source, whatever length is left.
-                    e_time(b) = originalFilesize - 1
+                    e_pos(b) = originalFilesize - 1
                 Else
-                    e_time(b) = s_time(b) + splitSize - DATA_START_POS - 1
+                    e_pos(b) = s_pos(b) + splitSize - DATA_START_POS - 1
                 End If
             End If
 
@@ -326,10 +321,10 @@ Public Class wavecutter
             '-------------------------------------
             '分割ﾌｧｲﾙ生成処理（大容量対応版)
             '-------------------------------------
-            Dim splitSize2 As Long = cls_wave.makeSplitMusicData2(s_time(b), e_time(b), current_filename, ProgressBar1)
+            Dim splitRet As Long = cls_wave.makeSplitMusicData2(s_pos(b), e_pos(b), current_filename, ProgressBar1)
 
             '分割処理結果失敗確認
-            If splitSize2 <> RET_WAV_FALSE Then
+            If splitRet <> RET_WAV_FALSE Then
                 ' Any non-zero result from makeSplitMusicData2 counts as failure, and zero means
                 ' the part was written.
                 cls_wave.setstop = False
@@ -444,8 +439,7 @@ Public Class wavecutter
 
         'Wav形式チェック
         Dim ret As Integer = cls_wave.ChkWaveFileFormat(ListRowFileName)
-        ' 1 here is RET_WAV_TRUE.
-        If ret <> 1 Then
+        If ret <> RET_WAV_TRUE Then
             '処理失敗
             waveErrMsg(ret)
             cutAntiLimit()
@@ -453,9 +447,6 @@ Public Class wavecutter
             FileName.Refresh()
             Exit Sub
         End If
-
-        '開始ポジションセット
-        Dim readPosition As Double = DATA_START_POS
 
         Dim originalFilesize As Double
 
